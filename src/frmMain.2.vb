@@ -424,6 +424,25 @@ Partial Public Class frmMain
         End If
     End Sub
 
+    ''' <summary>
+    ''' Deja los controles de test como al arrancar: botones ON/OFF en su texto de inicio, modo test
+    ''' inactivo y pestañas de test deshabilitadas.
+    ''' </summary>
+    Private Sub Restaurar_Controles()
+        btnGPSTestON_OFF.Text = "Test GPS ON"
+        btnTestTemperatura.Text = "Test TEMPERATURA ON"
+        btnTestFotocelulaON.Text = "Test FOTOCÉLULA ON"
+        btnBluePowerON_OFF.Text = "Power ON"
+        btnBlueModoVerboso_ONOFF.Text = "Modo Verboso ON"
+        btnBateriaModoVerbosoON_OFF.Text = "Test BATERÍA ON"
+        btnTestCorriente_Leds.Text = "Test LEDS ON"
+        btnTestCorrientePanel_ON_OFF.Text = "Test PANEL ON"
+        btnTestDips.Text = "Test DIPS ON"
+        btnTestIRON_OFF.Text = "Test IR ON"
+        tgbModoTest.ToggleState = ToggleButtonState.Inactive
+        tabControlTEST.Enabled = False
+    End Sub
+
 
     Private Sub btnGPSTestON_Click(sender As Object, e As EventArgs) Handles btnGPSTestON_OFF.Click
         Try

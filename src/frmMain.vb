@@ -172,7 +172,7 @@ Partial Public Class frmMain
                 ' Each chunk is decoded on its own, so a multi-byte UTF-8 character split between
                 ' two reads decodes as replacement characters. NUL bytes are removed before
                 ' display and parsing.
-                mDatosRecibidosSTR = System.Text.Encoding.UTF8.GetString(mDatosRecibidos).Replace(ControlChars.Null, "")
+                mDatosRecibidosSTR = System.Text.Encoding.UTF8.GetString(mDatosRecibidos).Replace(ControlChars.NullChar, "")
                 Console.WriteLine("Recibo    [" & mDatosRecibidos.Length & "] (" & DateAndTime.Now.ToString & "): " & String.Join(" ", mDatosRecibidos.[Select](Function(b) b.ToString())) & " ==> " & mDatosRecibidosSTR)
                 If mvarDatosRecibidosCOM.Length > 0 Then Console.WriteLine("Acumulado [" & mvarDatosRecibidosCOM.Length & "] (" & DateAndTime.Now.ToString & "): " & String.Join(", ", mvarDatosRecibidosCOM.[Select](Function(b) b.ToString())))
             End SyncLock

@@ -1,0 +1,17 @@
+Namespace My
+    'Arranque de la aplicación: el formulario principal es la instancia por defecto frmMain,
+    'la misma que usan modComunicaciones y modTest.
+    Partial Friend Class MyApplication
+        Public Sub New()
+            MyBase.New(Global.Microsoft.VisualBasic.ApplicationServices.AuthenticationMode.Windows)
+            Me.IsSingleInstance = False
+            Me.EnableVisualStyles = True
+            Me.SaveMySettingsOnExit = True
+            Me.ShutdownStyle = Global.Microsoft.VisualBasic.ApplicationServices.ShutdownMode.AfterMainFormCloses
+        End Sub
+
+        Protected Overrides Sub OnCreateMainForm()
+            Me.MainForm = Global.Test_B360.frmMain
+        End Sub
+    End Class
+End Namespace
