@@ -47,6 +47,7 @@ Module Baliza
             Return 0
         Finally
             If Not socat.HasExited Then socat.Kill()
+            File.Delete(enlace)
         End Try
     End Function
 

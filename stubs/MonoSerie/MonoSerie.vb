@@ -9,6 +9,10 @@ Imports System.Reflection
 Public Module Lanzador
     <STAThread>
     Function Main(args() As String) As Integer
+        If args.Contains("--configuracion") Then
+            Console.WriteLine(ConfiguracionMono())
+            Return 0
+        End If
         ' Sin la configuración de Mono con set_signal anulado, se vuelve a lanzar con ella.
         If Environment.GetEnvironmentVariable("MONO_CONFIG") Is Nothing Then
             Dim inicio As New ProcessStartInfo("mono", """" & Assembly.GetExecutingAssembly().Location & """ " & String.Join(" ", args)) With {.UseShellExecute = False}
