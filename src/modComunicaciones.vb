@@ -189,7 +189,7 @@ Module modComunicaciones
                                 RespuestaTrama = Nothing
                             Else
                                 'Sí hay inicio de trama localizar donde.
-                                GatoInicioTramaIn = Array.IndexOf(RespuestaTrama, &H23)
+                                GatoInicioTramaIn = Array.IndexOf(RespuestaTrama, CByte(&H23))
 
                             End If
 

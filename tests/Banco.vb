@@ -114,6 +114,8 @@ Public Class Banco
                                          If TypeOf control Is LinkLabel Then
                                              Dim link As LinkLabel = control
                                              GetType(LinkLabel).GetMethod("OnLinkClicked", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(link, {New LinkLabelLinkClickedEventArgs(link.Links(0))})
+                                         ElseIf TypeOf control Is TrackBar Then
+                                             GetType(Control).GetMethod("OnMouseUp", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(control, {New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)})
                                          ElseIf TypeOf control Is CheckBox Then
                                              CType(control, CheckBox).Checked = Not CType(control, CheckBox).Checked
                                          Else
@@ -128,6 +130,7 @@ Public Class Banco
     Public Sub Linea(texto As String)
         mBaliza.StandardInput.WriteLine(texto)
         mBaliza.StandardInput.Flush()
+        Thread.Sleep(150)
     End Sub
 
     Public ReadOnly Property Log As String
