@@ -334,10 +334,13 @@ Partial Public Class frmMain
 
             Next
 
+            'Tras un STOP no se envía nada más: el envío pondría a False el aviso de cancelación
+            If Not mvarProcesoConexionCanceladoPorUsuario Then
             If chkRotarOled.Checked Then
                 Test_RotarPantalla(1)
             Else
                 Test_RotarPantalla(0)
+            End If
             End If
 
             'Elimino el cursor de carga

@@ -41,6 +41,7 @@ Public Class Banco
         programa.Start()
         Esperar(Function() Application.OpenForms.OfType(Of frmMain).Any(Function(f) f.IsHandleCreated AndAlso f.Visible), 20)
         Form = Application.OpenForms.OfType(Of frmMain).First()
+        Esperar(Function() Form.nudAnoFabricacion.Value > 0)
         EnUI(Sub()
                  AlArrancar("ano") = Form.nudAnoFabricacion.Value
                  AlArrancar("semana") = Form.nudSemanaFabricacion.Value
