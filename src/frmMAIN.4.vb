@@ -575,5 +575,120 @@ Partial Public Class frmMain
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Evento click de los botones de rotación del display: 0º o 180º
+    ''' </summary>
+    ''' <param name="sender"></param>
+    ''' <param name="e"></param>
+    ''' <remarks></remarks>
+    Private Sub btnRotarDisplay_Click(sender As Object, e As EventArgs) Handles btnRotarDisplay0.Click, btnRotarDisplay180.Click
+        Try
+            Dim rotacion As Byte = IIf(sender.name = "btnRotarDisplay180", 1, 0)
+            If Test_RotarPantalla(rotacion) Then
+                AppendTextoenColor(rtbTestEnCurso, vbCrLf & "DISPLAY: ROTACIÓN " & IIf(rotacion = 1, "180º", "0º") & " OK" & vbCrLf, COLOR_VERDE)
+            Else
+                AppendTextoenColor(rtbTestEnCurso, vbCrLf & "DISPLAY: ROTACIÓN " & IIf(rotacion = 1, "180º", "0º") & " ERROR", COLOR_ROJO)
+            End If
+        Catch ex As Exception
+            MsgBox("Error en rotación del display: " & ex.Message, MsgBoxStyle.Critical)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Evento click del botón de envío de SMS del 4G -LP- al número indicado
+    ''' </summary>
+    ''' <param name="sender"></param>
+    ''' <param name="e"></param>
+    ''' <remarks></remarks>
+    Private Sub btnTest4G_LP_EnviarSMS_Click(sender As Object, e As EventArgs) Handles btnTest4G_LP_EnviarSMS.Click
+        Try
+            If Test_4G_LP_EnviarSMS(CStr(nudTest4G_LP_TelfSMS.Value)) Then
+                AppendTextoenColor(rtbTestEnCurso, vbCrLf & "4G -LP-: SMS ENVIADO A " & nudTest4G_LP_TelfSMS.Value & vbCrLf, COLOR_VERDE)
+            Else
+                AppendTextoenColor(rtbTestEnCurso, vbCrLf & "4G -LP-: SMS ERROR", COLOR_ROJO)
+            End If
+        Catch ex As Exception
+            MsgBox("Error test: " & ex.Message, MsgBoxStyle.Critical)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Cambio del tipo de dispositivo: se guarda en los ajustes y un SVM no tiene timemark de GPS
+    ''' </summary>
+    ''' <param name="sender"></param>
+    ''' <param name="e"></param>
+    ''' <remarks></remarks>
+    Private Sub chkDispositivoSVM_CheckedChanged(sender As Object, e As EventArgs) Handles chkDispositivoSVM.CheckedChanged
+        Try
+            My.Settings.DispositivoSVM = chkDispositivoSVM.Checked
+            My.Settings.Save()
+            chkGPSTimemark.Visible = Not chkDispositivoSVM.Checked
+        Catch ex As Exception
+            MsgBox("Error al guardar el tipo de dispositivo: " & ex.Message, MsgBoxStyle.Critical)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Guarda el registro del test como informe en el fichero que elija el usuario
+    ''' </summary>
+    ''' <param name="sender"></param>
+    ''' <param name="e"></param>
+    ''' <remarks></remarks>
+    Private Sub lnkGuardarInforme_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles lnkGuardarInforme.LinkClicked
+        Try
+            If sfdInforme.ShowDialog() = DialogResult.OK Then
+                rtbTestEnCurso.SaveFile(sfdInforme.FileName, RichTextBoxStreamType.PlainText)
+                AppendTextoenColor(rtbTestEnCurso, vbCrLf & "INFORME GUARDADO EN " & sfdInforme.FileName, COLOR_VERDE)
+            End If
+        Catch ex As Exception
+            MsgBox("Error al guardar el informe: " & ex.Message, MsgBoxStyle.Critical)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Test completo: modo test y, uno tras otro, los tests de cada parte con sus propios botones.
+    ''' Los de botón ON/OFF se encienden, esperan unos segundos a sus lecturas y se apagan.
+    ''' </summary>
+    ''' <param name="sender"></param>
+    ''' <param name="e"></param>
+    ''' <remarks></remarks>
+    Private Sub btnIniciarTestCompleto_Click(sender As Object, e As EventArgs) Handles btnIniciarTestCompleto.Click
+        Try
+            AppendTextoenColor(rtbTestEnCurso, vbCrLf & "** TEST COMPLETO **", COLOR_VERDE)
+            btnTestOn_Click(btnTestOn, EventArgs.Empty)
+            If Not tabControlTEST.Enabled Then Exit Sub
+
+            Test_Completo_ON_OFF(btnGPSTestON_OFF, AddressOf btnGPSTestON_Click)
+            sldPWM_MouseUp(Nothing, Nothing)
+            Test_Completo_ON_OFF(btnTestTemperatura, AddressOf btnTestTemperatura_Click)
+            Test_Completo_ON_OFF(btnTestFotocelulaON, AddressOf btnTestFotocelulaON_Click)
+            btnTestBluetooth_Click(btnTestBluetooth, EventArgs.Empty)
+            Mi_Sleep(SEGUNDOS_LECTURAS_TEST_COMPLETO * 1000)
+            btnTestDisplay_Click(btnTestDisplay, EventArgs.Empty)
+            Test_Completo_ON_OFF(btnBateriaModoVerbosoON_OFF, AddressOf btnBateriaModoVerbosoON_OFF_Click)
+            btnTestMemoria_Click(btnTestMemoria, EventArgs.Empty)
+            Test_Completo_ON_OFF(btnTestCorriente_Leds, AddressOf btnTestCorriente_Leds_Click)
+            Test_Completo_ON_OFF(btnTestCorrientePanel_ON_OFF, AddressOf btnTestCorrientePanel_ON_OFF_Click)
+            Test_Completo_ON_OFF(btnTestDips, AddressOf btnTestDips_Click)
+            Test_Completo_ON_OFF(btnTestIRON_OFF, AddressOf btnTestIRON_OFF_Click)
+            btnTestRTClecturaFecha_Click(btnTestRTClecturaFecha, EventArgs.Empty)
+
+            AppendTextoenColor(rtbTestEnCurso, vbCrLf & "** TEST COMPLETO FINALIZADO **" & vbCrLf, COLOR_VERDE)
+        Catch ex As Exception
+            MsgBox("Error en test completo: " & ex.Message, MsgBoxStyle.Critical)
+        End Try
+    End Sub
+
+    Public Const SEGUNDOS_LECTURAS_TEST_COMPLETO As Integer = 5
+
+    ''' <summary>
+    ''' Enciende un test de botón ON/OFF, espera sus lecturas y lo apaga, para que fije su veredicto
+    ''' </summary>
+    Private Sub Test_Completo_ON_OFF(boton As Button, manejador As EventHandler)
+        If boton.Text.EndsWith("ON") Then manejador(boton, EventArgs.Empty)
+        Mi_Sleep(SEGUNDOS_LECTURAS_TEST_COMPLETO * 1000)
+        If boton.Text.EndsWith("OFF") Then manejador(boton, EventArgs.Empty)
+    End Sub
+
 #End Region
 End Class

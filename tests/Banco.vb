@@ -61,18 +61,23 @@ Public Class Banco
         End Get
     End Property
 
-    ''' <summary>Contesta cada cuadro de mensaje del programa con la siguiente respuesta de la cola.</summary>
+    ''' <summary>Contesta cada diálogo del programa (mensajes, guardar fichero) con la siguiente respuesta de la cola.</summary>
     Private Sub Contestar()
         Do
             Thread.Sleep(50)
             Try
-                For Each dialogo As Form In Application.OpenForms.Cast(Of Form).ToArray().Where(Function(f) f.GetType().Name = "MessageBoxForm" AndAlso f.Visible)
-                    Dim texto As String = dialogo.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(dialogo)
+                For Each dialogo As Form In Application.OpenForms.Cast(Of Form).ToArray().Where(Function(f) f.Modal AndAlso f.Visible)
+                    Dim campo As FieldInfo = dialogo.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
+                    Dim texto As String = If(campo Is Nothing, dialogo.Text, campo.GetValue(dialogo))
                     Dim respuesta As DialogResult = If(Respuestas.Count > 0, Respuestas.Dequeue(), DialogResult.OK)
                     SyncLock Dialogos
                         Dialogos.Add(texto)
                     End SyncLock
-                    dialogo.Invoke(Sub() dialogo.DialogResult = respuesta)
+                    If campo Is Nothing AndAlso respuesta = DialogResult.OK AndAlso dialogo.AcceptButton IsNot Nothing Then
+                        dialogo.Invoke(Sub() dialogo.AcceptButton.PerformClick())
+                    Else
+                        dialogo.Invoke(Sub() dialogo.DialogResult = respuesta)
+                    End If
                 Next
             Catch ex As Exception
             End Try
