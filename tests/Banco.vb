@@ -132,6 +132,11 @@ Public Class Banco
         Thread.Sleep(100)
     End Sub
 
+    ''' <summary>Espera a que la baliza haya recibido la trama (bytes en decimal separados por espacios).</summary>
+    Public Sub Recibida(trama As String)
+        Assert.True(Esperar(Function() SalidaBaliza.Contains("<- " & trama)), "Trama no recibida: " & trama)
+    End Sub
+
     ''' <summary>Una línea que la baliza envía al programa.</summary>
     Public Sub Linea(texto As String)
         mBaliza.StandardInput.WriteLine(texto)

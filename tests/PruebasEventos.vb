@@ -12,17 +12,13 @@ Public Class PruebasEventos
         b.ModoTest()
     End Sub
 
-    Private Sub Recibida(trama As String)
-        Assert.True(b.Esperar(Function() b.SalidaBaliza.Contains("<- " & trama)), "Trama no recibida: " & trama)
-    End Sub
-
     <Fact>
     Sub RotarDisplay_180Y0()
         b.Pulsar(f.btnRotarDisplay180)
-        Recibida("64 51 54 48 14 1 1 0 0 44 1 1")
+        b.Recibida("64 51 54 48 14 1 1 0 0 44 1 1")
         Assert.EndsWith("DISPLAY: ROTACIÓN 180º OK", b.Log.TrimEnd())
         b.Pulsar(f.btnRotarDisplay0)
-        Recibida("64 51 54 48 14 1 1 0 0 44 1 0")
+        b.Recibida("64 51 54 48 14 1 1 0 0 44 1 0")
         Assert.EndsWith("DISPLAY: ROTACIÓN 0º OK", b.Log.TrimEnd())
     End Sub
 
@@ -30,7 +26,7 @@ Public Class PruebasEventos
     Sub SMS4GLP_LlevaElNumeroEscrito()
         b.EnUI(Sub() f.nudTest4G_LP_TelfSMS.Value = 600123456)
         b.Pulsar(f.btnTest4G_LP_EnviarSMS)
-        Recibida("64 51 54 48 24 3 17 0 0 0 11 2 9 6 0 0 1 2 3 4 5 6")
+        b.Recibida("64 51 54 48 24 3 17 0 0 0 11 2 9 6 0 0 1 2 3 4 5 6")
         Assert.EndsWith("4G -LP-: SMS ENVIADO A 600123456", b.Log.TrimEnd())
     End Sub
 

@@ -17,11 +17,6 @@ Public Class PruebasPartes
         Return b.EnUI(Function() c.Text)
     End Function
 
-    ''' <summary>Espera a que la baliza haya recibido la trama (bytes en decimal separados por espacios).</summary>
-    Private Sub Recibida(trama As String)
-        Assert.True(b.Esperar(Function() b.SalidaBaliza.Contains("<- " & trama)), "Trama no recibida: " & trama)
-    End Sub
-
     <Fact>
     Sub GPS_LineasRTCYVeredicto()
         b.Pulsar(f.btnGPSTestON_OFF)
@@ -44,7 +39,7 @@ Public Class PruebasPartes
     Sub PWM_EnviaElValorAlSoltar()
         b.EnUI(Sub() f.sldPWM.Value = 75)
         b.Pulsar(f.sldPWM)
-        Recibida("64 51 54 48 15 3 12 0 0 0 2 2 75")
+        b.Recibida("64 51 54 48 15 3 12 0 0 0 2 2 75")
         Assert.Contains("** LED: PWM BALIZA = 75% OK", b.Log)
         Assert.Equal("verde", b.Marca(f.pboxPWM))
     End Sub
@@ -97,7 +92,7 @@ Public Class PruebasPartes
         Assert.Equal("Modo Verboso ON", Texto(f.btnBlueModoVerboso_ONOFF))
 
         b.Pulsar(f.btnBlueModoSleep)
-        Recibida("64 51 54 48 14 3 3 0 0 0 1 5")
+        b.Recibida("64 51 54 48 14 3 3 0 0 0 1 5")
         Assert.Contains("BLUETOOTH: SLEEP ON", b.Log)
     End Sub
 
@@ -114,7 +109,7 @@ Public Class PruebasPartes
     Sub Bateria_AjusteYModoVerboso()
         b.EnUI(Sub() f.nudAjusteBateria.Value = 3.5D)
         b.Pulsar(f.btnTestAjustarBateria)
-        Recibida("64 51 54 48 18 3 11 0 0 0 5 2 " & String.Join(" ", BitConverter.GetBytes(3.5F)))
+        b.Recibida("64 51 54 48 18 3 11 0 0 0 5 2 " & String.Join(" ", BitConverter.GetBytes(3.5F)))
         Assert.Equal("verde", b.Marca(f.pboxAjusteBateria))
 
         b.Pulsar(f.btnBateriaModoVerbosoON_OFF)
@@ -129,7 +124,7 @@ Public Class PruebasPartes
     <Fact>
     Sub Memoria_Verificada()
         b.Pulsar(f.btnTestMemoria)
-        Recibida("64 51 54 48 14 3 10 0 0 0 1 0")
+        b.Recibida("64 51 54 48 14 3 10 0 0 0 1 0")
         Assert.Equal("verde", b.Marca(f.pboxTestMemoria))
     End Sub
 
@@ -137,7 +132,7 @@ Public Class PruebasPartes
     Sub CorrienteLeds_AjusteYModoVerboso()
         b.EnUI(Sub() f.nudAjusteCorrienteLeds.Value = 350)
         b.Pulsar(f.btnTestAjusteCorrienteLeds)
-        Recibida("64 51 54 48 18 3 12 0 0 0 5 5 " & String.Join(" ", BitConverter.GetBytes(350.0F)))
+        b.Recibida("64 51 54 48 18 3 12 0 0 0 5 5 " & String.Join(" ", BitConverter.GetBytes(350.0F)))
         Assert.Equal("verde", b.Marca(f.pboxAjusteLeds))
         b.Pulsar(f.btnTestCorriente_Leds)
         b.Linea("ILED => 120")
@@ -150,7 +145,7 @@ Public Class PruebasPartes
     Sub CorrientePanel_AjusteYModoVerboso()
         b.EnUI(Sub() f.nudAjusteCorrientePanel.Value = 500)
         b.Pulsar(f.btnTestAjusteCorrientePanel)
-        Recibida("64 51 54 48 18 3 13 0 0 0 5 2 " & String.Join(" ", BitConverter.GetBytes(500.0F)))
+        b.Recibida("64 51 54 48 18 3 13 0 0 0 5 2 " & String.Join(" ", BitConverter.GetBytes(500.0F)))
         Assert.Equal("verde", b.Marca(f.pboxAjustePanel))
         b.Pulsar(f.btnTestCorrientePanel_ON_OFF)
         b.Linea("I PANEL => 80")
@@ -234,7 +229,7 @@ Public Class PruebasPartes
         b.EnUI(Sub() f.chkRotarOled.Checked = True)
         b.Pulsar(f.btnEscribirConfigBasica, DialogResult.Yes, DialogResult.No, DialogResult.OK)
         Assert.Contains("3 tramas escritas de forma correcta", b.Dialogos)
-        Recibida("64 51 54 48 14 1 1 0 0 44 1 1")
+        b.Recibida("64 51 54 48 14 1 1 0 0 44 1 1")
 
         b.EnUI(Sub()
                    f.chkRotarOled.Checked = False
@@ -244,7 +239,7 @@ Public Class PruebasPartes
         b.EnUI(Sub() f.txtTramasConfiguracion.Text = tramas)
         Assert.Equal(5, Text.RegularExpressions.Regex.Matches(b.SalidaBaliza, "<- 64 51 54 48 14 1 0 0 1 0 1 7 0 0").Count)
         Assert.Contains("Se han producido 1 errores en la escritura", b.Dialogos)
-        Recibida("64 51 54 48 14 1 1 0 0 44 1 0")
+        b.Recibida("64 51 54 48 14 1 1 0 0 44 1 0")
         Assert.Equal("ESCRIBIR CONFIGURACIÓN", Texto(f.btnEscribirConfigBasica))
     End Sub
 
@@ -268,7 +263,7 @@ Public Class PruebasPartes
     Sub GSM_4G_4GLP_EncendidoConPinLineasYApagado()
         b.EnUI(Sub() f.nudPin.Value = 1234)
         b.Pulsar(f.btnTestGSM_ON, DialogResult.Yes, DialogResult.Yes)
-        Recibida("64 51 54 48 16 3 14 0 0 0 3 1 4 210")
+        b.Recibida("64 51 54 48 16 3 14 0 0 0 3 1 4 210")
         Assert.True(b.EnUI(Function() f.chkGSM_Tension4v.Checked))
         b.Linea("Mensaje SMS enviado")
         b.Linea("Nueva llamada => 600123456")
@@ -281,16 +276,16 @@ Public Class PruebasPartes
         Assert.EndsWith("GSM: TEST OFF", b.Log.TrimEnd())
 
         b.Pulsar(f.btnTest4G_ON, DialogResult.Yes, DialogResult.Yes)
-        Recibida("64 51 54 48 16 3 16 0 0 0 3 1 4 210")
+        b.Recibida("64 51 54 48 16 3 16 0 0 0 3 1 4 210")
         b.Pulsar(f.btnTest4G_OFF)
-        Recibida("64 51 54 48 14 3 16 0 0 0 1 0")
+        b.Recibida("64 51 54 48 14 3 16 0 0 0 1 0")
         b.Pulsar(f.btnTest4G_LP_ON, DialogResult.Yes, DialogResult.Yes)
-        Recibida("64 51 54 48 16 3 17 0 0 0 3 1 4 210")
+        b.Recibida("64 51 54 48 16 3 17 0 0 0 3 1 4 210")
         Assert.Contains("4G -LP-: TENSIÓN 4V OK", b.Log)
         b.Pulsar(f.btnTest4G_LP_OFF)
         Assert.EndsWith("4G -LP-: TEST OFF", b.Log.TrimEnd())
         b.Pulsar(f.btnTestGSM_ON, DialogResult.No)
-        Recibida("64 51 54 48 14 3 17 0 0 0 1 0")
+        b.Recibida("64 51 54 48 14 3 17 0 0 0 1 0")
         Assert.EndsWith("4G -LP-: TEST OFF", b.Log.TrimEnd())
     End Sub
 
