@@ -73,13 +73,16 @@ Public Class PruebasReglas
     End Sub
 
     <Fact>
-    Sub EnviarTrama_SinRespuestaDevuelveNadaAlAcabarElTiempo()
+    Sub EnviarTrama_RespuestaVerificadaOSinRespuestaAlAcabarElTiempo()
         b.ModoTest()
         Dim inicio As Date = Now
         ' Una trama que la baliza no contesta (longitud menor que una trama).
         Assert.Null(b.EnUI(Function() EnviarTrama_EsperarRespuesta({64, 51, 54, 48, 5, 0}, 500)))
         Assert.True((Now - inicio).TotalMilliseconds >= 500)
-        Assert.NotNull(b.EnUI(Function() EnviarTrama_EsperarRespuesta(mPeticion, 2000)))
+        ' Una respuesta verificada acaba la espera antes de su tiempo.
+        inicio = Now
+        Assert.Equal(mRespuesta, b.EnUI(Function() EnviarTrama_EsperarRespuesta(mPeticion, 2000)))
+        Assert.True((Now - inicio).TotalMilliseconds < 1500)
     End Sub
 
     <Fact>
