@@ -637,7 +637,7 @@ Partial Public Class frmMain
     Private Sub lnkGuardarInforme_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles lnkGuardarInforme.LinkClicked
         Try
             If sfdInforme.ShowDialog() = DialogResult.OK Then
-                rtbTestEnCurso.SaveFile(sfdInforme.FileName, RichTextBoxStreamType.PlainText)
+                IO.File.WriteAllText(sfdInforme.FileName, rtbTestEnCurso.Text, System.Text.Encoding.UTF8)
                 AppendTextoenColor(rtbTestEnCurso, vbCrLf & "INFORME GUARDADO EN " & sfdInforme.FileName, COLOR_VERDE)
             End If
         Catch ex As Exception

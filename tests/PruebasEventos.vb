@@ -54,10 +54,10 @@ Public Class PruebasEventos
         IO.File.Delete(ruta)
         b.EnUI(Sub()
                    f.sfdInforme.FileName = ruta
-                   f.AppendTextoenColor(f.rtbTestEnCurso, vbCrLf & "linea del informe", Color.Green)
+                   f.AppendTextoenColor(f.rtbTestEnCurso, vbCrLf & "línea del informe", Color.Green)
                End Sub)
         b.Pulsar(f.lnkGuardarInforme, DialogResult.OK)
-        Assert.Contains("linea del informe", IO.File.ReadAllText(ruta))
+        Assert.Contains("línea del informe", IO.File.ReadAllText(ruta))
     End Sub
 
     <Fact>
