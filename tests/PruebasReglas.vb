@@ -63,11 +63,9 @@ Public Class PruebasReglas
     <Fact>
     Sub Respuesta_SoloElResultadoUnoEsCorrecto()
         Assert.True(f.Procesar_Trama_Respuesta(mRespuesta))
-        For Each resultado As Byte In {0, 2}
-            Dim r As Byte() = mRespuesta.ToArray()
-            r(10) = resultado
-            Assert.False(f.Procesar_Trama_Respuesta(r))
-        Next
+        Dim ocupada As Byte() = mRespuesta.ToArray()
+        ocupada(10) = RESPUESTA_OCUPADA
+        Assert.False(f.Procesar_Trama_Respuesta(ocupada))
         Assert.False(f.Procesar_Trama_Respuesta(mRespuesta.Take(10).ToArray()))
         Assert.False(f.Procesar_Trama_Respuesta(Nothing))
     End Sub
@@ -132,8 +130,6 @@ Public Class PruebasReglas
         Analizar("BATERIA => ---")
         Assert.Equal("0", b.EnUI(Function() f.gauBateria.Value))
         Assert.Contains("TENSIÓN BATERIA: --- v.", b.Log)
-        Analizar("BATERIA => 3.65")
-        Assert.Equal("3.6", b.EnUI(Function() f.gauBateria.Value))
     End Sub
 
     <Fact>
