@@ -584,10 +584,11 @@ Partial Public Class frmMain
     Private Sub btnRotarDisplay_Click(sender As Object, e As EventArgs) Handles btnRotarDisplay0.Click, btnRotarDisplay180.Click
         Try
             Dim rotacion As Byte = IIf(sender.name = "btnRotarDisplay180", 1, 0)
+            Dim grados As String = IIf(rotacion = 1, "180º", "0º")
             If Test_RotarPantalla(rotacion) Then
-                AppendTextoenColor(rtbTestEnCurso, vbCrLf & "DISPLAY: ROTACIÓN " & IIf(rotacion = 1, "180º", "0º") & " OK" & vbCrLf, COLOR_VERDE)
+                AppendTextoenColor(rtbTestEnCurso, vbCrLf & "DISPLAY: ROTACIÓN " & grados & " OK" & vbCrLf, COLOR_VERDE)
             Else
-                AppendTextoenColor(rtbTestEnCurso, vbCrLf & "DISPLAY: ROTACIÓN " & IIf(rotacion = 1, "180º", "0º") & " ERROR", COLOR_ROJO)
+                AppendTextoenColor(rtbTestEnCurso, vbCrLf & "DISPLAY: ROTACIÓN " & grados & " ERROR", COLOR_ROJO)
             End If
         Catch ex As Exception
             MsgBox("Error en rotación del display: " & ex.Message, MsgBoxStyle.Critical)
