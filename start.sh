@@ -9,8 +9,9 @@ PUERTO=${PUERTO:-/dev/ttyUSB_COM9}
 dotnet build stubs/MonoSerie/MonoSerie.vbproj -nologo -v q > /dev/null
 dotnet build stubs/Baliza/Baliza.vbproj -nologo -v q > /dev/null
 cd stubs/MonoSerie/bin/Debug/net48
-(sleep 2; exec mono MonoSerie.exe) &
+CONFIGURACION=$(mono MonoSerie.exe --configuracion)
+(sleep 2; MONO_CONFIG=$CONFIGURACION MONO_IOMAP=all exec mono MonoSerie.exe) &
 PROGRAMA=$!
-trap 'kill $PROGRAMA 2> /dev/null; pkill -f "MonoSerie.exe" 2> /dev/null || true' EXIT
+trap 'kill $PROGRAMA 2> /dev/null || true' EXIT
 echo "En Test B360 elija el puerto $PUERTO en 'Puerto PC' y pulse CONECTAR."
 mono ../../../../Baliza/bin/Debug/net48/Baliza.exe "$PUERTO" "$@"
