@@ -162,7 +162,7 @@ Partial Public Class frmMain
             My.Settings.Save()
             MsgBox("Cambios realizados correctamente", MsgBoxStyle.Information, "")
         Catch ex As Exception
-
+            MsgBox("Error en :" & ex.Message, MsgBoxStyle.Critical)
         End Try
     End Sub
 
@@ -553,7 +553,7 @@ Partial Public Class frmMain
             End If
 
         Catch ex As Exception
-
+            MsgBox("Error test: " & ex.Message, MsgBoxStyle.Critical)
         End Try
     End Sub
 
@@ -571,7 +571,7 @@ Partial Public Class frmMain
                 AppendTextoenColor(rtbTestEnCurso, vbCrLf & "IRIDIUM: TEST OFF ERROR", COLOR_ROJO)
             End If
         Catch ex As Exception
-
+            MsgBox("Error test: " & ex.Message, MsgBoxStyle.Critical)
         End Try
     End Sub
 

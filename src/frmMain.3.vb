@@ -39,7 +39,7 @@ Partial Public Class frmMain
 
     ''' <summary>
     ''' The command is sent only here, not on ValueChanged, so a drag sends one value when released
-    ''' instead of one per step. The handler reads neither argument, which lets the KeyDown handler
+    ''' instead of one per step. The handler reads neither argument, which lets the KeyUp handler
     ''' pass Nothing.
     ''' </summary>
     Private Sub sldPWM_MouseUp(sender As Object, e As MouseEventArgs) Handles sldPWM.MouseUp
@@ -62,9 +62,9 @@ Partial Public Class frmMain
             MsgBox("Error en :" & ex.Message, MsgBoxStyle.Critical)
         End Try
     End Sub
-    Private Sub sldPWM_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles sldPWM.KeyDown
-        ' KeyData includes modifier flags, so Shift+Left or Ctrl+Right do not match and send
-        ' nothing.
+    Private Sub sldPWM_KeyUp(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles sldPWM.KeyUp
+        ' On KeyUp the slider has already applied the step, so the new value is sent. KeyData
+        ' includes modifier flags, so Shift+Left or Ctrl+Right do not match and send nothing.
         If e.KeyData = Keys.Left Or e.KeyData = Keys.Right Then
             sldPWM_MouseUp(Nothing, Nothing)
         End If

@@ -156,7 +156,7 @@ Partial Public Class frmMain
             Dim mDatosRecibidosSTR As String
             comPC.Read(mDatosRecibidos, 0, mNumBtR)
 
-            SyncLock mvarDatosRecibidosCOM
+            SyncLock mvarCerrojoDatosRecibidosCOM
                 Try
                     If mvarDatosRecibidosCOM Is Nothing Then
                         mvarDatosRecibidosCOM = New Byte(-1) {}
@@ -191,9 +191,11 @@ Partial Public Class frmMain
                     'LA CORTAMOS POR EL 0D (CHR(13))
                     Dim mTramaCompleta() As String = mvarDatosRecibidosCOMstr.Split(vbCr)
 
-                    For i = 0 To mTramaCompleta.Length - 1
-                        ' Every piece is analysed, including a trailing incomplete one. The raw
-                        ' bytes passed are only this event's chunk, not the bytes of that frame.
+                    For i = 0 To mTramaCompleta.Length - 2
+                        ' Every piece but the last is analysed: the last is a trailing incomplete
+                        ' one, kept below until its line ending arrives, or the LF of the final
+                        ' CRLF. The raw bytes passed are only this event's chunk, not the bytes of
+                        ' that frame.
                         AnalizarTestEnCurso(mDatosRecibidos, mTramaCompleta(i))
                     Next
 

@@ -19,6 +19,7 @@ Module modComunicaciones
     'Util para acumular u informar datos recibidos
     Public mvarDatosRecibidosCOM() As Byte = {}     'Registro de bytes
     Public mvarDatosRecibidosCOMstr As String = ""   'Alternativa en formato string
+    Public ReadOnly mvarCerrojoDatosRecibidosCOM As New Object   'Cerrojo del registro de bytes (el array se sustituye)
 
     'Rellena con los puertos disponibles el combo introducido
     Public Sub RellenarComboComs(ByRef combcoms As ComboBox)
@@ -162,6 +163,8 @@ Module modComunicaciones
                     If (mvarProcesoConexionError And c >= 2) _
                         Or DateAndTime.Now > Retardo Then
                         Console.WriteLine(vbCrLf + " Salgo por TIMEOUT!!!")
+                        'Sin respuesta verificada: lo recibido no vale como respuesta
+                        RespuestaTrama = Nothing
                         GoTo TerminarBucle
                     End If
                     'Si se cancela el proceso, salir
@@ -172,7 +175,7 @@ Module modComunicaciones
                     End If
 
                     'Si la comunicación serie está abierta, recomponer la respuesta
-                    SyncLock (mvarDatosRecibidosCOM) 'carga sincronizada
+                    SyncLock (mvarCerrojoDatosRecibidosCOM) 'carga sincronizada
                         ' Each received chunk is appended once and the buffer emptied, so no byte
                         ' is read twice. If no '#' has arrived, all collected bytes are discarded.
                         ' Otherwise the start is the first '#'.
@@ -562,12 +565,12 @@ salidaError:
         'Usar elegantemente
         Try
 
-            Dim FechaInicioTrama As TimeSpan = New TimeSpan(Now.Day, Now.Hour, Now.Minute, Now.Second, Now.Millisecond)
-            Dim FechaVeces As TimeSpan = FechaInicioTrama.Add(New TimeSpan(0, 0, 0, 0, MiliSegundosIn))
+            Dim FechaInicioTrama As Date = Now
+            Dim FechaVeces As Date = FechaInicioTrama.AddMilliseconds(MiliSegundosIn)
 
             ' Busy-waits while pumping the message loop, so UI events are handled during the
             ' delay.
-            While New TimeSpan(Now.Day, Now.Hour, Now.Minute, Now.Second, Now.Millisecond) < FechaVeces
+            While Now < FechaVeces
                 Try
                     Application.DoEvents()
                 Catch es As Exception

@@ -432,8 +432,9 @@ Module modTest
             Dim comando(13) As Byte
 
 
-            ' Bytes 0 to 3 are a fixed header written as literal values. Byte 4 takes a module
-            ' code, 5 the version and 6 the action.
+            ' Bytes 0 to 3 are a fixed header written as literal values. Byte 4 is the frame
+            ' length, 14 as in Enviar_Telemando (TEST_GSM has that value), 5 the version and 6 the
+            ' action.
             comando(0) = 64 '@
             comando(1) = 51
             comando(2) = 54

@@ -144,6 +144,14 @@ Public Class Banco
         Thread.Sleep(150)
     End Sub
 
+    ''' <summary>Bytes que la baliza envía tal cual, sin fin de línea, por su extremo de la línea serie.</summary>
+    Public Sub Bytes(datos As Byte())
+        Using linea As New IO.FileStream(IO.Path.Combine(IO.Path.GetTempPath(), "baliza_" & mBaliza.Id), IO.FileMode.Open, IO.FileAccess.Write, IO.FileShare.ReadWrite)
+            linea.Write(datos, 0, datos.Length)
+        End Using
+        Thread.Sleep(150)
+    End Sub
+
     Public ReadOnly Property Log As String
         Get
             Return EnUI(Function() Form.rtbTestEnCurso.Text)

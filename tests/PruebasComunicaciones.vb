@@ -56,6 +56,12 @@ Public Class PruebasComunicaciones
         b.Linea("OLED => NOT FOUND")
         Assert.True(b.Esperar(Function() b.Form.rtbTestEnCurso.Text.Contains("OLED NO DETECTADO")))
         Assert.DoesNotContain("OLED => NOT FOUND", b.Log)
+
+        ' Una línea y el comienzo de la siguiente llegan juntos: el comienzo se analiza una vez, completo.
+        b.Bytes(Text.Encoding.ASCII.GetBytes("BATERIA => 3.5" & vbCrLf & "BATERIA => 3"))
+        b.Bytes(Text.Encoding.ASCII.GetBytes(".7" & vbCrLf))
+        Assert.True(b.Esperar(Function() b.Form.rtbTestEnCurso.Text.Contains("TENSIÓN BATERIA: 3.7 v.")))
+        Assert.DoesNotContain("TENSIÓN BATERIA: 3 v.", b.Log)
     End Sub
 
     <Fact>

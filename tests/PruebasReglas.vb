@@ -77,6 +77,11 @@ Public Class PruebasReglas
         ' Una trama que la baliza no contesta (longitud menor que una trama).
         Assert.Null(b.EnUI(Function() EnviarTrama_EsperarRespuesta({64, 51, 54, 48, 5, 0}, 500)))
         Assert.True((Now - inicio).TotalMilliseconds >= 500)
+        ' Una respuesta incompleta no vale como respuesta al acabar el tiempo.
+        Dim espera As IAsyncResult = f.BeginInvoke(New Func(Of Byte())(Function() EnviarTrama_EsperarRespuesta({64, 51, 54, 48, 5, 0}, 1000)))
+        Threading.Thread.Sleep(300)
+        b.Bytes(mRespuesta.Take(8).ToArray())
+        Assert.Null(f.EndInvoke(espera))
         ' Una respuesta verificada acaba la espera antes de su tiempo.
         inicio = Now
         Assert.Equal(mRespuesta, b.EnUI(Function() EnviarTrama_EsperarRespuesta(mPeticion, 2000)))
