@@ -121,7 +121,7 @@ Partial Public Class frmMain
 
             End If
 
-            If CInt(chkDispositivoSVM.CheckState) = CheckState.Unchecked Then
+            If chkDispositivoSVM.CheckState = CheckState.Unchecked Then
                 ReDim Preserve trama_a_enviar(14)
                 'serialización
                 trama_a_enviar(4) = &HF 'tamaño de la trama
@@ -156,7 +156,7 @@ Partial Public Class frmMain
                 Exit Sub
             End If
 
-            AppendTextoenColor(rtbTestEnCurso, vbCrLf & "Hw: " & CStr(nudVersionHardware.Value) & "." & CStr(nudSubversionHW.Value), Color.Fuchsia)
+            AppendTextoenColor(rtbTestEnCurso, vbCrLf & "Hw: " & nudVersionHardware.Value & "." & nudSubversionHW.Value, Color.Fuchsia)
             My.Settings.VersionHw = nudVersionHardware.Value
             My.Settings.SubversionHw = nudSubversionHW.Value
             My.Settings.Save()
@@ -230,13 +230,8 @@ Partial Public Class frmMain
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function Uint32ToBytes(ByVal ValorIn As Int32) As Byte()
-        Dim Resultado As Byte()
         Try
-
-            ReDim Preserve Resultado(3)
-            Resultado = BitConverter.GetBytes(ValorIn)
-
-            Return Resultado
+            Return BitConverter.GetBytes(ValorIn)
         Catch ex As Exception
             Return Nothing
         End Try
@@ -266,9 +261,6 @@ Partial Public Class frmMain
             Dim l_config_basica As New List(Of Byte())
 
 
-            'Creo el array auxiliar de la trama para ir empaquetando datos y guardando la trama en la lista
-            Dim mvar_arr_aux As Byte()
-
             'Creo los otros objetos auxiliares que me van a hacer falta
             Dim array_string_aux As String()
 
@@ -286,9 +278,7 @@ Partial Public Class frmMain
                     array_bytes_aux(i) = CByte(array_string_aux(i))
                 Next
 
-                mvar_arr_aux = array_bytes_aux
-
-                l_config_basica.Add(mvar_arr_aux)
+                l_config_basica.Add(array_bytes_aux)
             Next
 
 

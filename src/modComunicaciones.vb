@@ -106,8 +106,7 @@ Module modComunicaciones
             CalcularCRC16(tramatx, tramatx.Length - 3, True)
 
             'Enviar y esperar respuesta
-            Dim respuesta = EnviarTrama_EsperarRespuesta(tramatx, 3000)
-            Return respuesta
+            Return EnviarTrama_EsperarRespuesta(tramatx, 3000)
         Catch es As Exception
             MsgBox("Error al enviar trama: " & es.Message, MsgBoxStyle.Critical)
 
@@ -586,12 +585,9 @@ salidaError:
 
     Public Function FloatToBytes(ValorIn As Single) As Byte()
         Try
-            Dim ret() As Byte = New Byte(3) {}
             ' BitConverter returns bytes in the machine's order, least significant first on
-            ' little-endian systems. The array allocated above is replaced.
-            ret = BitConverter.GetBytes(ValorIn)
-
-            Return ret
+            ' little-endian systems.
+            Return BitConverter.GetBytes(ValorIn)
         Catch ex As Exception
             Return Nothing
         End Try
@@ -604,12 +600,8 @@ salidaError:
     ''' </summary>
     Public Function Uint32ToBytes(ValorIn As Integer) As Byte()
         Try
-            Dim ret() As Byte
-            ReDim Preserve ret(3)
-            ' Negative values come out in two's complement. The array sized above is replaced.
-            ret = BitConverter.GetBytes(ValorIn)
-
-            Return ret
+            ' Negative values come out in two's complement.
+            Return BitConverter.GetBytes(ValorIn)
         Catch ex As Exception
             Return Nothing
         End Try
