@@ -372,9 +372,8 @@ Partial Public Class frmMain
             If IsNothing(TramaIn) Then Return False
             If TramaIn.Length < 11 Then Return False
             Dim mvar_tipo_orden = TramaIn(5)
-            Dim mvar_orden As Byte = TramaIn(6)
-            Dim error_orden = TramaIn(10)
-            If error_orden = 1 Then
+            Dim error_orden = TramaIn(POS_RESULTADO)
+            If error_orden = RESPUESTA_OK Then
                 Select Case mvar_tipo_orden
                     Case &H0
                         'num de serie
@@ -532,9 +531,9 @@ Partial Public Class frmMain
                 If MsgBox("Mida la tensión de referencia de 5v." & vbCrLf & "¿Es correcta?",
                            MsgBoxStyle.YesNo, "Verificar 5v") = MsgBoxResult.Yes Then
                     AppendTextoenColor(rtbTestEnCurso, vbCrLf & "IRIDIM: TENSIÓN 5V OK", COLOR_VERDE)
-                    chkIridium_Tension5v.CheckState = 1
+                    chkIridium_Tension5v.CheckState = CheckState.Checked
                 Else
-                    chkIridium_Tension5v.CheckState = 0
+                    chkIridium_Tension5v.CheckState = CheckState.Unchecked
                     Dim valor_5v = InputBox("¿Tensión en el punto 5v.?", "Verificar")
                     AppendTextoenColor(rtbTestEnCurso, vbCrLf & "IRIDIUM: TENSIÓN 5V ERROR " & "(" & valor_5v & ".v" & ")", COLOR_ROJO)
                 End If

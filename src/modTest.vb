@@ -426,26 +426,24 @@ Module modTest
         Dim resp() As Byte
 
         Try
-            Dim ListaTramas As New List(Of Byte())
             ' The frame is 14 bytes, indices 0 to 13. Only 0 to 11 are set below, so 12 and 13 are
             ' still zero when CalcularCRC16 is called.
             Dim comando(13) As Byte
 
 
             ' Bytes 0 to 3 are a fixed header written as literal values. Byte 4 is the frame
-            ' length, 14 as in Enviar_Telemando (TEST_GSM has that value), 5 the version and 6 the
-            ' action.
+            ' length, 14 as in Enviar_Telemando, 5 the version and 6 the action.
             comando(0) = 64 '@
             comando(1) = 51
             comando(2) = 54
             comando(3) = 48 '0
-            comando(4) = TEST_GSM
+            comando(4) = &HE
             comando(5) = 1  'version
             comando(6) = 1  'acción
 
             ' Only elements 2, 1 and 0 of the converted size are copied, in that order, into bytes
             ' 7 to 9. The size field is therefore three bytes wide and element 3 is never sent.
-            Dim Num As Byte() = Uint32ToBytes(CInt(44))  'Calculamos el tamaño del bloque
+            Dim Num As Byte() = Uint32ToBytes(44)  'Calculamos el tamaño del bloque
 
             comando(7) = Num(2)        'Tamaño total
             comando(8) = Num(1)
