@@ -564,12 +564,12 @@ salidaError:
         'Usar elegantemente
         Try
 
-            Dim FechaInicioTrama As Date = Now
-            Dim FechaVeces As Date = FechaInicioTrama.AddMilliseconds(MiliSegundosIn)
+            Dim FechaInicio As Date = Now
+            Dim FechaFin As Date = FechaInicio.AddMilliseconds(MiliSegundosIn)
 
             ' Busy-waits while pumping the message loop, so UI events are handled during the
             ' delay.
-            While Now < FechaVeces
+            While Now < FechaFin
                 Try
                     Application.DoEvents()
                 Catch es As Exception
